@@ -1,0 +1,34 @@
+Public Class FileReportedTests
+    <Fact>
+    Sub NoArgumentsPrintsUsage()
+        Dim output = Program("FileReported")
+        Assert.Contains("insufficient number of arguments", output)
+        Assert.Contains("-a/e 25/12/1234 [-v]", output)
+    End Sub
+
+    <Fact>
+    Sub HelpPrintsItsTextAndTheChecksStillRun()
+        Dim output = Program("FileReported", "--help")
+        Assert.Contains("A program for copying or moving files", output)
+        Assert.Contains("Please specify a run mode", output)
+    End Sub
+
+    <Fact>
+    Sub DryRunListsMatchingFilesInTheSubfolders()
+        Dim work = Tree()
+        MakeFile(work, "sub/deeper/e.txt")
+        Dim output = Program("FileReported", "-d", "-w", work, "-x", ".txt", "-a", "2021-01-01")
+        Assert.Contains(Path.Combine(work, "sub", "b.txt"), output)
+        Assert.DoesNotContain(Path.Combine(work, "sub", "c.log"), output)
+        Assert.DoesNotContain(Path.Combine(work, "a.txt"), output)
+        Assert.DoesNotContain("e.txt", output)
+    End Sub
+
+    <Fact>
+    Sub ChecksPrintTheirMessage()
+        Assert.Contains("Please specify a run mode", Program("FileReported", "-w", "work", "-x", ".txt", "-e", "2021-01-01"))
+        Assert.Contains("Please specify a working directory", Program("FileReported", "-d", "-x", ".txt", "-e", "2021-01-01"))
+        Assert.Contains("Please specify either a date", Program("FileReported", "-d", "-w", "work", "-x", ".txt"))
+        Assert.Contains("Please specify a Destination directory", Program("FileReported", "-m", "-w", "work", "-x", ".txt", "-e", "2021-01-01"))
+    End Sub
+End Class
