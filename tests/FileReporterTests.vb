@@ -80,4 +80,30 @@ Public Class FileReporterTests
         Assert.Contains("An error has occured during the operation", output)
         Assert.Contains("Error Description:", output)
     End Sub
+
+    <Fact>
+    Sub MoveFlattensMatchesIntoTheTarget()
+        Dim work = Tree(), target = NewFolder()
+        Program("FileReporter", "-m", "-w", work, "-n", target, "-x", ".txt", "-e", "2021-01-01")
+        Assert.Equal({"a.txt", "b.txt"}, Directory.GetFiles(target).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
+        Assert.False(File.Exists(Path.Combine(work, "sub", "b.txt")))
+        Assert.True(File.Exists(Path.Combine(work, "new.txt")))
+    End Sub
+
+    <Fact>
+    Sub CopyLeavesTheFilesInBothFolders()
+        Dim work = Tree(), target = NewFolder()
+        Program("FileReporter", "-c", "-w", work, "-n", target, "-x", ".txt", "-e", "2021-01-01")
+        Assert.True(File.Exists(Path.Combine(target, "b.txt")))
+        Assert.True(File.Exists(Path.Combine(work, "sub", "b.txt")))
+    End Sub
+
+    <Fact>
+    Sub DeleteRemovesOnlyTheMatches()
+        Dim work = Tree()
+        Program("FileReporter", "-o", "-w", work, "-n", NewFolder(), "-x", ".txt", "-e", "2021-01-01")
+        Assert.Equal({"c.log"}, Directory.GetFiles(Path.Combine(work, "sub")).Select(AddressOf Path.GetFileName))
+        Assert.False(File.Exists(Path.Combine(work, "a.txt")))
+        Assert.True(File.Exists(Path.Combine(work, "d.dat")))
+    End Sub
 End Class

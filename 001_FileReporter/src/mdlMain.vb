@@ -305,7 +305,7 @@ Module mdlMain
             End
         End If
 
-        ' Move and copy first run DryRun, because Action works only from the lstFiles that the
+        ' Move, copy and delete first run DryRun, because Action works only from the lstFiles that the
         ' scan fills.
         Select Case strRunMode
             Case "dry"
@@ -320,7 +320,7 @@ Module mdlMain
                 DryRun()
                 'Then do the file actions
                 Action()
-            Case "copy"
+            Case "copy", "delete"
                 DryRun()
                 Action()
         End Select
@@ -462,8 +462,8 @@ e:
         Dim strParts() As String
 
         For intLoop = 0 To lstFiles.Count - 1
-            strParts = Split(lstFiles(intLoop), "\")
-            ' The last piece after splitting on "\" is the bare file name.
+            strParts = Split(lstFiles(intLoop), Path.DirectorySeparatorChar)
+            ' The last piece after splitting on the platform's separator is the bare file name.
             strPartName = strParts.GetValue(strParts.GetUpperBound(0))
             If strRunMode = "move" Then
                 Console.WriteLine("Moving " & strPartName)
@@ -471,11 +471,11 @@ e:
                 ' bare name, so two matches with the same name from different subfolders meet at
                 ' one target. File.Move and File.Copy without overwrite throw when the target
                 ' exists, and the handler in Main then ends the run.
-                File.Move(lstFiles(intLoop), strDestDir & "\" & strPartName)
+                File.Move(lstFiles(intLoop), strDestDir & Path.DirectorySeparatorChar & strPartName)
             End If
             If strRunMode = "copy" Then
                 Console.WriteLine("Copying " & strPartName)
-                File.Copy(lstFiles(intLoop), strDestDir & "\" & strPartName)
+                File.Copy(lstFiles(intLoop), strDestDir & Path.DirectorySeparatorChar & strPartName)
             End If
             If strRunMode = "delete" Then
                 Console.WriteLine("Deleting " & strPartName)
