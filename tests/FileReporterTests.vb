@@ -43,6 +43,7 @@ Public Class FileReporterTests
         output = Program("FileReporter", "-d", "-w", work, "-x", ".txt", "-g", "2021-01-01")
         Assert.Contains(Path.Combine(work, "a.txt"), output)
         Assert.DoesNotContain(Path.Combine(work, "new.txt"), output)
+        Assert.Contains("Date Created:   2021-01-01", output)
     End Sub
 
     <Fact>
@@ -53,6 +54,16 @@ Public Class FileReporterTests
         Dim log = Assert.Single(Directory.GetFiles(AppContext.BaseDirectory, "FileReporter_*.log").Except(before))
         Assert.Contains(Path.Combine(work, "a.txt"), File.ReadAllText(log))
         File.Delete(log)
+    End Sub
+
+    <Fact>
+    Sub LogGoesIntoTheGivenFolder()
+        Dim work = Tree(), logs = NewFolder()
+        Program("FileReporter", "-d", "-w", work, "-x", ".txt", "-e", "2021-01-01", "-l", logs)
+        Dim log = File.ReadAllText(Assert.Single(Directory.GetFiles(logs, "FileReporter_*.log")))
+        Assert.Contains(" Bytes " & vbTab & vbTab & Path.Combine(work, "a.txt"), log)
+        Assert.Contains(" Bytes " & vbTab & vbTab & Path.Combine(work, "sub", "b.txt"), log)
+        Assert.Contains("Total number of files to be actioned:   2", log)
     End Sub
 
     <Fact>

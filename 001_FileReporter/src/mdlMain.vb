@@ -16,10 +16,10 @@ Module mdlMain
     Public strAppName As String = System.Environment.GetCommandLineArgs(0)
     Public rflAssembly As Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
     ''' <summary>
-    ''' InStrRev gives the 1-based position of the last backslash, so the substring keeps it:
-    ''' "C:\Tools\fr.exe" gives "C:\Tools\". The default log path relies on that trailing backslash.
+    ''' InStrRev gives the 1-based position of the last separator, so the substring keeps it:
+    ''' "/opt/tools/fr.dll" gives "/opt/tools/". The default log path relies on that trailing separator.
     ''' </summary>
-    Public strAppPath As String = rflAssembly.Location.Substring(0, InStrRev(rflAssembly.Location, "\"))
+    Public strAppPath As String = rflAssembly.Location.Substring(0, InStrRev(rflAssembly.Location, Path.DirectorySeparatorChar))
     ''' <summary>
     ''' The debug text starts with a line break, so it prints apart from whatever came before it.
     ''' </summary>
@@ -27,10 +27,10 @@ Module mdlMain
     Public bolVVVerbose As Boolean
     Public strLogFile As String
     ''' <summary>
-    ''' This drops the last four characters, a ".exe" extension, from the name. It replaces "/" and
+    ''' This takes the bare program name without its folder or extension. It replaces "/" and
     ''' ":", which file names cannot hold, in the culture-formatted date and time.
     ''' </summary>
-    Public strLogName As String = Left(strAppName, Len(strAppName) - 4) & "_" & Replace(Date.Today, "/", "-") & "_" & Replace(TimeOfDay, ":", "-") & ".log"
+    Public strLogName As String = Path.GetFileNameWithoutExtension(strAppName) & "_" & Replace(Date.Today, "/", "-") & "_" & Replace(TimeOfDay, ":", "-") & ".log"
     Public bolLogging As Boolean
     Public strRunMode As String
     Public strWorkDir As String
@@ -61,7 +61,7 @@ Module mdlMain
     Public strHelpDateAoM As String = "Use: " & strAppName & " -a/e/g 21/06/1973" & vbCrLf & _
                                       "-a   Date Last Accessed: Files which have not been ACCESSED since the date given will be actioned" & vbCrLf & _
                                       "-e   Date Last Modified: Files which have not been MODIFIED since the date given will be actioned" & vbCrLf & _
-                                      "-e   Date Created: Files which have been CREATED before this date will be actioned"
+                                      "-g   Date Created: Files which have been CREATED before this date will be actioned"
     Public strHelpVerbose As String = "The verbose option simple enables a greater more verbose level of debug logging for when errors occued and the debug log is dumped to the screen" & vbCrLf & _
                                       "Use: " & strAppName & " -v"
     Public strHelpLogging As String = "This option enables the creation of an output log which will store debugging info of the program. You use the logging switch '-l' and specifiy a full path to store the log in a custom directory or if no path is given the program execution directorty is used" & vbCrLf & _
@@ -185,7 +185,7 @@ Module mdlMain
                     Else
                         dtSupplied = args(intLoop + 1)
                         bolCreated = True
-                        DebugInfo("Date Last Modified:   " & args(intLoop + 1), 0)
+                        DebugInfo("Date Created:   " & args(intLoop + 1), 0)
                         intLoop += 1
                     End If
                 Case "-v"
@@ -245,10 +245,9 @@ Module mdlMain
                     If intLoop + 1 > args.Length - 1 Then
                         strLogFile = strAppPath & strLogName
                     Else
-                        ' The folder is joined straight to the log name with no separator, so it
-                        ' needs a trailing backslash to put the log inside it. Whatever argument
-                        ' follows -l is taken as the folder, even another switch.
-                        strLogFile = args(intLoop + 1) & strLogName
+                        ' The log goes inside the folder. Whatever argument follows -l is taken
+                        ' as the folder, even another switch.
+                        strLogFile = Path.Combine(args(intLoop + 1), strLogName)
                         intLoop += 1
                     End If
                 Case "-z"
