@@ -31,4 +31,15 @@ Public Class FileReportedTests
         Assert.Contains("Please specify either a date", Program("FileReported", "-d", "-w", "work", "-x", ".txt"))
         Assert.Contains("Please specify a Destination directory", Program("FileReported", "-m", "-w", "work", "-x", ".txt", "-e", "2021-01-01"))
     End Sub
+
+    <Fact>
+    Sub MoveAndCopyHandOnToFileReporter()
+        Dim work = Tree(), copies = NewFolder(), moved = NewFolder()
+        Program("FileReported", "-c", "-w", work, "-n", copies, "-x", ".txt", "-e", "2021-01-01")
+        Assert.True(File.Exists(Path.Combine(copies, "b.txt")))
+        Assert.True(File.Exists(Path.Combine(work, "sub", "b.txt")))
+        Program("FileReported", "-m", "-w", work, "-n", moved, "-x", ".txt", "-e", "2021-01-01")
+        Assert.Equal({"a.txt", "b.txt"}, Directory.GetFiles(moved).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
+        Assert.False(File.Exists(Path.Combine(work, "sub", "b.txt")))
+    End Sub
 End Class

@@ -4,7 +4,7 @@ Imports System.IO
 ''' All state lives in module-level fields, so each process handles exactly one run. Main ends the
 ''' program with End on every path.
 ''' </summary>
-Module mdlMain
+Public Module mdlMain
 
     'Global vars
     Public intLoop As Integer

@@ -149,10 +149,8 @@ Module mdlMain
             Select Case strRunMode
                 Case "dry"
                     DryRun()
-                Case "move"
-
-                Case "copy"
-
+                Case "move", "copy"
+                    FileReporter.mdlMain.Main(args)
             End Select
         End If
         Exit Sub
