@@ -39,7 +39,7 @@ Public Class FileReportedTests
         Assert.True(File.Exists(Path.Combine(copies, "b.txt")))
         Assert.True(File.Exists(Path.Combine(work, "sub", "b.txt")))
         Program("FileReported", "-m", "-w", work, "-n", moved, "-x", ".txt", "-e", "2021-01-01")
-        Assert.Equal({"a.txt", "b.txt"}, Directory.GetFiles(moved).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
+        Assert.Equal({"a.txt", "b.txt"}, Names(moved))
         Assert.False(File.Exists(Path.Combine(work, "sub", "b.txt")))
     End Sub
 End Class

@@ -96,7 +96,7 @@ Public Class FileReporterTests
     Sub MoveFlattensMatchesIntoTheTarget()
         Dim work = Tree(), target = NewFolder()
         Program("FileReporter", "-m", "-w", work, "-n", target, "-x", ".txt", "-e", "2021-01-01")
-        Assert.Equal({"a.txt", "b.txt"}, Directory.GetFiles(target).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name))
+        Assert.Equal({"a.txt", "b.txt"}, Names(target))
         Assert.False(File.Exists(Path.Combine(work, "sub", "b.txt")))
         Assert.True(File.Exists(Path.Combine(work, "new.txt")))
     End Sub
@@ -113,7 +113,7 @@ Public Class FileReporterTests
     Sub DeleteRemovesOnlyTheMatches()
         Dim work = Tree()
         Program("FileReporter", "-o", "-w", work, "-n", NewFolder(), "-x", ".txt", "-e", "2021-01-01")
-        Assert.Equal({"c.log"}, Directory.GetFiles(Path.Combine(work, "sub")).Select(AddressOf Path.GetFileName))
+        Assert.Equal({"c.log"}, Names(Path.Combine(work, "sub")))
         Assert.False(File.Exists(Path.Combine(work, "a.txt")))
         Assert.True(File.Exists(Path.Combine(work, "d.dat")))
     End Sub

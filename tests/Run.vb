@@ -35,6 +35,10 @@ Module Run
         Return fullName
     End Function
 
+    Function Names(folder As String) As String()
+        Return Directory.GetFiles(folder).Select(AddressOf Path.GetFileName).OrderBy(Function(name) name).ToArray()
+    End Function
+
     ''' <summary>
     ''' A working folder with old a.txt, sub/b.txt, sub/c.log and d.dat, and a new new.txt.
     ''' </summary>
