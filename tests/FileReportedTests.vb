@@ -14,14 +14,16 @@ Public Class FileReportedTests
     End Sub
 
     <Fact>
-    Sub DryRunListsMatchingFilesInTheSubfolders()
+    Sub DryRunListsOldMatchingFilesAtEveryDepth()
         Dim work = Tree()
         MakeFile(work, "sub/deeper/e.txt")
-        Dim output = Program("FileReported", "-d", "-w", work, "-x", ".txt", "-a", "2021-01-01")
+        Dim output = Program("FileReported", "-d", "-w", work, "-x", "*.txt", "-a", "2021-01-01")
+        Assert.Contains(Path.Combine(work, "a.txt"), output)
         Assert.Contains(Path.Combine(work, "sub", "b.txt"), output)
+        Assert.Contains(Path.Combine(work, "sub", "deeper", "e.txt"), output)
         Assert.DoesNotContain(Path.Combine(work, "sub", "c.log"), output)
-        Assert.DoesNotContain(Path.Combine(work, "a.txt"), output)
-        Assert.DoesNotContain("e.txt", output)
+        Assert.DoesNotContain(Path.Combine(work, "new.txt"), output)
+        Assert.Contains(Path.Combine(work, "d.dat"), Program("FileReported", "-d", "-w", work, "-x", "*", "-e", "2021-01-01"))
     End Sub
 
     <Fact>
@@ -35,10 +37,10 @@ Public Class FileReportedTests
     <Fact>
     Sub MoveAndCopyHandOnToFileReporter()
         Dim work = Tree(), copies = NewFolder(), moved = NewFolder()
-        Program("FileReported", "-c", "-w", work, "-n", copies, "-x", ".txt", "-e", "2021-01-01")
+        Program("FileReported", "-c", "-w", work, "-n", copies, "-x", "*.txt", "-e", "2021-01-01")
         Assert.True(File.Exists(Path.Combine(copies, "b.txt")))
         Assert.True(File.Exists(Path.Combine(work, "sub", "b.txt")))
-        Program("FileReported", "-m", "-w", work, "-n", moved, "-x", ".txt", "-e", "2021-01-01")
+        Program("FileReported", "-m", "-w", work, "-n", moved, "-x", "*.txt", "-e", "2021-01-01")
         Assert.Equal({"a.txt", "b.txt"}, Names(moved))
         Assert.False(File.Exists(Path.Combine(work, "sub", "b.txt")))
     End Sub

@@ -70,9 +70,8 @@ Module mdlMain
                             Console.WriteLine("Use: " & strAppName & " -x *.txt,*.mp3,*.avi,*.*")
                             End
                         Else
-                            ' Each entry is later compared as an exact, case-sensitive string to
-                            ' FileInfo.Extension, which includes the leading dot (".txt" for
-                            ' "a.txt").
+                            ' Each entry is later matched with Like, case-sensitively, against the
+                            ' whole file name: "*.txt" matches "a.txt", and "*" any name.
                             objFileExt = Split(args(intLoop + 1), ",")
                             DebugInfo("File Extentions:   ", False)
                             ' Split returns a zero-based array, so this runs from 0 to count - 1.
@@ -88,8 +87,8 @@ Module mdlMain
                             Console.WriteLine("Use: " & strAppName & " -a 21/06/1973")
                             End
                         Else
-                            ' The date is kept as the text given and is never parsed. Only its
-                            ' presence is checked.
+                            ' The date is kept as the text given. DryRun converts it when it
+                            ' compares the file times.
                             dtAccessed = args(intLoop + 1)
                             DebugInfo("Date Last Accessed:   " & args(intLoop + 1), False)
                             intLoop += 1
@@ -171,11 +170,10 @@ Module mdlMain
 
         Console.WriteLine("1")
         Dim objDir As System.IO.DirectoryInfo
-        Dim aryDirectories() As System.IO.DirectoryInfo = dirWorking.GetDirectories()
+        Dim aryDirectories() As System.IO.DirectoryInfo = dirWorking.GetDirectories("*", System.IO.SearchOption.AllDirectories).Prepend(dirWorking).ToArray()
         Console.WriteLine("2")
         Console.WriteLine("3")
-        ' Only the immediate subfolders of the working folder are scanned. Files in the working
-        ' folder itself and in deeper folders are not listed.
+        ' The working folder itself and all its subfolders, at any depth, are scanned.
         For Each objDir in aryDirectories
             Console.WriteLine("4")
             objFiles = objDir.GetFiles()
@@ -185,7 +183,9 @@ Module mdlMain
                 ' the handler in Main, because DryRun runs inside Main's On Error scope.
                 For intLoop = 0 to UBound(objFileExt) - LBound(objFileExt)
                     Console.WriteLine("6")
-                    If objFile.Extension = objFileExt.GetValue(intLoop) Then
+                    ' A date that was not given does not filter; a given one converts in the
+                    ' machine's culture, and text that does not convert reaches errHandler.
+                    If objFile.Name Like objFileExt.GetValue(intLoop) AndAlso (dtAccessed = "" OrElse objFile.LastAccessTime < CDate(dtAccessed)) AndAlso (dtModified = "" OrElse objFile.LastWriteTime < CDate(dtModified)) Then
                         Console.WriteLine("7")
                         Console.WriteLine(objFile.FullName)
                     End If
