@@ -410,12 +410,14 @@ e:
             For intLoop = 0 To UBound(objFileExt) - LBound(objFileExt)
                 ' The "=" comparison is case-sensitive under the default Option Compare Binary,
                 ' and Extension includes the dot. So ".TXT" does not match ".txt", and list
-                ' entries need their dot. A file matching two entries, such as ".txt" together
-                ' with ".*", is passed to CheckFile twice, so it is listed and counted twice.
-                If fiNext.Extension = objFileExt.GetValue(intLoop) OrElse objFileExt.GetValue(intLoop) = ".*" Then
+                ' entries need their dot. An entry in FileReported's wildcard form, such as
+                ' "*.txt", is matched against the whole name with Like. A file is checked once,
+                ' at the first entry it matches, even when it matches ".txt" and ".*".
+                If fiNext.Extension = objFileExt.GetValue(intLoop) OrElse objFileExt.GetValue(intLoop) = ".*" OrElse fiNext.Name Like objFileExt.GetValue(intLoop) Then
                     'Check if the file meets the date criteria
                     'pass the full name to the checker and let it decide what to do
                     CheckFile(fiNext.FullName)
+                    Exit For
                 End If
             Next
         Next
@@ -492,9 +494,9 @@ e:
             Case Is < 1024
                 SizeUnits = intBytes & " Bytes"
             Case Is < 1048576
-                ' The thresholds are powers of 1024 but the divisors are powers of 1000. The text
-                ' is trimmed by characters rather than rounded: 2048 bytes gives 2.048, which
-                ' minus its last two characters reads "2.0 KB".
+                ' The thresholds are powers of 1024 but the divisors are powers of 1000. Len of a
+                ' Double is its size, 8, so Left keeps at most six characters here and four in
+                ' the larger units, without rounding: 2048 bytes gives "2.048 KB", 2000 "2 KB".
                 SizeUnits = Left(intBytes / 1000, Len(intBytes / 1000) - 2) & " KB"
             Case Is < 1073741824
                 SizeUnits = Left(intBytes / 1000000, Len(intBytes / 1000000) - 4) & " MB"
