@@ -77,7 +77,7 @@ Module mdlMain
                             ' Split returns a zero-based array, so this runs from 0 to count - 1.
                             ' For example, "*.txt,*.mp3" gives indexes 0 and 1.
                             For intLoop2 = 0 to UBound(objFileExt) - LBound(objFileExt)
-                                DebugInfo(CStr(objFileExt.GetValue(intLoop2)), False)
+                                DebugInfo(objFileExt.GetValue(intLoop2), False)
                             Next intLoop2
                             intLoop +=1
                         End If
