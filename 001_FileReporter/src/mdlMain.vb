@@ -527,32 +527,32 @@ e:
 
     Sub Credits()
         Dim strMessage As String
-        Dim intColour As Integer
+        Dim intExtraLines As Integer
         strMessage = "                        Alan Porter and Simon Trelawny                         " & vbCrLf & _
                      "                          Property of Example Works                           " & vbCrLf & vbCrLf & _
                      "                               Free To Distribute                               " & vbCrLf & vbCrLf & _
                      "     Please share this application with all your friends, family and admins    " & vbCrLf & _
                      "                    and keep the worlds servers clean!                       "
-        intColour = 0
+        intExtraLines = 0
         ' Each pass prints a longer prefix of the message followed by blank lines, so the text
         ' scrolls upward. At 100 ms per character, the display takes a tenth of a second per
-        ' character of the message. intColour only lowers the blank-line count as the position
-        ' passes each band of about 80 characters.
+        ' character of the message. intExtraLines, roughly the lines the message takes below its
+        ' first, lowers the blank-line count as the position passes each band of about 80 characters.
         For intLoop = 1 To Len(strMessage)
             Select Case intLoop
                 Case Is <= 80
-                    intColour = 0
+                    intExtraLines = 0
                 Case Is <= 161
-                    intColour = 1
+                    intExtraLines = 1
                 Case Is <= 241
-                    intColour = 3
+                    intExtraLines = 3
                 Case Is <= 321
-                    intColour = 6
+                    intExtraLines = 6
                 Case Is <= 400
-                    intColour = 7
+                    intExtraLines = 7
             End Select
             Console.WriteLine(Left(strMessage, intLoop))
-            For intLoop2 = 1 To (23 - intColour)
+            For intLoop2 = 1 To (23 - intExtraLines)
                 Console.WriteLine("")
             Next
             System.Threading.Thread.Sleep(100)
